@@ -10,10 +10,10 @@ Imports ExcelDataReader
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
-        Public Property ConnectionString As String
+        Private ReadOnly _connectionString As String
 
         Public Sub New(ByVal connectionString As String)
-            Me.ConnectionString = connectionString
+            _connectionString = connectionString
         End Sub
 
         ''' <summary>
@@ -22,7 +22,7 @@ Namespace Global.System.Data.OleDb
         Public ReadOnly Property DataSource As String
             Get
                 Dim builder As New DbConnectionStringBuilder()
-                builder.ConnectionString = ConnectionString
+                builder.ConnectionString = _connectionString
                 Return builder("Data Source").ToString
             End Get
         End Property
