@@ -83,15 +83,16 @@ Public Class SimpleGraphData
             ' Jet 4.0 reads .xls files, and by default takes column names from the first row.
             mConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & FileName + "; Extended Properties=Excel 8.0;"
 
-            Dim mExcelCon = New OleDbConnection(mConnectionString)
-            mExcelCon.Open()
-            Dim mExcelCmd As New OleDbCommand("select * from [Tabelle1$]", mExcelCon)
-            Dim mExcelAdp As New OleDbDataAdapter
-            mExcelAdp.SelectCommand = mExcelCmd
-            Dim mExcelDs As New DataSet()
-            mExcelAdp.Fill(mExcelDs)
-            mExcelCon.Close()
-            Return mExcelDs
+            Using mExcelCon = New OleDbConnection(mConnectionString)
+                mExcelCon.Open()
+                Dim mExcelCmd As New OleDbCommand("select * from [Tabelle1$]", mExcelCon)
+                Dim mExcelAdp As New OleDbDataAdapter
+                mExcelAdp.SelectCommand = mExcelCmd
+                Dim mExcelDs As New DataSet()
+                mExcelAdp.Fill(mExcelDs)
+                mExcelCon.Close()
+                Return mExcelDs
+            End Using
 
         Catch ex As Exception
             Return Nothing

@@ -10,6 +10,7 @@ Imports ExcelDataReader
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
+        Implements IDisposable
         Private ReadOnly _connectionString As String
 
         Public Sub New(ByVal connectionString As String)
@@ -32,6 +33,10 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Sub Close()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
         End Sub
     End Class
 
