@@ -6,6 +6,7 @@ Imports System.Data.Common
 Public Class SimpleGraphData
 
     Private m_Nodes As ObservableCollection(Of NodeModel)
+    Private m_ReadError As Exception
 
     ''' <summary>
     ''' A collection of nodes.
@@ -24,8 +25,10 @@ Public Class SimpleGraphData
         Nodes = New ObservableCollection(Of NodeModel)
 
         ' Path follows the working directory, not the executable's folder; only the first table is
-        ' used.
-        Dim data As DataTable = GetDataFromExcel(System.IO.Directory.GetCurrentDirectory() + "/Network.xls").Tables(0)
+        ' used. A workbook that cannot be read stops the load with the cause the read met.
+        Dim workbook As DataSet = GetDataFromExcel(System.IO.Directory.GetCurrentDirectory() + "/Network.xls")
+        If workbook Is Nothing Then Throw New IOException("Network.xls cannot be read.", m_ReadError)
+        Dim data As DataTable = workbook.Tables(0)
 
 
         For Each dr As DataRow In data.Rows
@@ -95,6 +98,7 @@ Public Class SimpleGraphData
             End Using
 
         Catch ex As Exception
+            m_ReadError = ex
             Return Nothing
         End Try
     End Function

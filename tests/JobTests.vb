@@ -21,6 +21,10 @@ Public Class JobTests
         Assert.Equal({graph.Nodes(1), graph.Nodes(2)}, graph.Nodes(0).Connections.Select(Function(c) c.Target))
         Assert.Equal({graph.Nodes(4), graph.Nodes(5)}, beta.Connections.Select(Function(c) c.Target))
         Assert.Null(graph.Nodes(3).Connections)
+
+        ' Without the workbook the load stops with the cause the read met, not a null reference.
+        Directory.SetCurrentDirectory(Directory.CreateTempSubdirectory().FullName)
+        Assert.NotNull(Assert.Throws(Of IOException)(Function() New SimpleGraphData()).InnerException)
     End Sub
 
     <Fact>
